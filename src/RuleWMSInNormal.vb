@@ -102,7 +102,12 @@ Public Class RuleWMSInNormal
                         Else
                             iPcsPerPalletInItem = objCargo.PCSPerPallet
                         End If
-                        iPalletID = Math.Ceiling(iPalletCount / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                        iPalletID = 0
+                        If iPcsPerPalletInItem > 0 Then
+                            iPalletID = Math.Ceiling(iPalletCount / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                        Else
+                            strErrorMsg = "未设置每托件数!"
+                        End If
                         If iPalletID > 1 Then
                             iRowPcsQty = Int(iPalletCount / G_objService.SB_MyVal(iPcsPerPalletInItem))
                             For i As Integer = 1 To iRowPcsQty
@@ -179,6 +184,7 @@ Public Class RuleWMSInNormal
                 strSQL = strSQL & " InItemStyleNo='" & SQLText(objSQL.Fields("InItemStyleNo").Value) & "' "
                 strSQL = strSQL & "   and "
                 strSQL = strSQL & " InItemPCSPerPallet='" & SQLText(objSQL.Fields("InItemPCSPerPallet").Value) & "' and  "
+                strSQL = strSQL & " InQtyPerPackage='" & SQLText(objSQL.Fields("InQtyPerPackage").Value) & "' and  "
                 strSQL = strSQL & " InItemStatus='" & SQLText(objSQL.Fields("InItemStatus").Value) & "' "
                 objSQL1 = G_objService.DB_ExecSelectSQL(strSQL, False)
                 Do Until objSQL1.EOF

@@ -25,6 +25,13 @@ Module modDB
 
         If Not objRoot Is Nothing Then
             '------------------------------------------------------------------
+            objNodeList = objRoot.SelectSingleNode("DEBUG_" & strPlugInKey)
+            If Not objNodeList Is Nothing Then
+                If objNodeList.InnerText = "1" Then
+                    G_bDebug = True
+                End If
+            End If
+            '------------------------------------------------------------------
             objNodeList = objRoot.SelectSingleNode(strPlugInKey)
             If Not objNodeList Is Nothing Then
                 Return objNodeList.InnerText
@@ -33,14 +40,6 @@ Module modDB
             objNodeList = objRoot.SelectSingleNode(conXMLConn)
             If Not objNodeList Is Nothing Then
                 Return objNodeList.InnerText
-            End If
-
-            '------------------------------------------------------------------
-            objNodeList = objRoot.SelectSingleNode("DEBUG_" & strPlugInKey)
-            If Not objNodeList Is Nothing Then
-                If objNodeList.InnerText = "1" Then
-                    G_bDebug = True
-                End If
             End If
         End If
 

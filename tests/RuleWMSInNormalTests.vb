@@ -4,9 +4,9 @@ Imports PlugInRuleWMSIn
 Imports Xunit
 
 Public Class RuleWMSInNormalTests
-    '物料M1每托10件，M2每托6件；普通库位A01..A03，10类库位C01,C02
-    Private Const conBase As String = "insert into MTMaterial values ('M1',10),('M2',6);" &
-        "insert into MTLocation values ('A01',0),('A02',0),('A03',0),('C01',10),('C02',10);" &
+    '物料M1每托10件，M2每托6件，M3未设；普通库位A01..A04，10类库位C01,C02
+    Private Const conBase As String = "insert into MTMaterial values ('M1',10),('M2',6),('M3',0);" &
+        "insert into MTLocation values ('A01',0),('A02',0),('A03',0),('A04',0),('C01',10),('C02',10);" &
         "insert into WMSInItem (InItemID,InMainID,InItemCargoNo,InItemCargoName,InItemCodeNo,InItemStyleNo,InItemQty,InItemPCSPerPallet,InQtyPerPackage,InItemStatus) values "
 
     '宿主数据库：表结构、基础资料及入库单1的货物
@@ -81,11 +81,16 @@ Public Class RuleWMSInNormalTests
     <Fact>
     Public Sub ItemWithoutPcsPerPalletTakesTheMaterials()
         Assert.Equal({"1 A01 6/1 1:6/1", "2 A02 6/1 1:6/1", "3 A03 0/0 1:1/1"}, RunOrder("(1,1,'M2','Nut','C2','S1',13,0,6,0)", ""))
+        Dim objSvc As SysServer = NewService("(1,1,'M3','Pin','C3','S1',8,0,2,0)")
+        Dim objRule As RuleWMSInNormal = HostRule(objSvc)
+        Assert.True(objRule.Execute(1, ""))
+        Assert.Equal("未设置每托件数!", objRule.ErrorMsg)
+        Assert.Empty(Pallets(objSvc))
     End Sub
 
     <Fact>
     Public Sub RemaindersOfLikeItemsShareOnePallet()
-        Assert.Equal({"1 A01 10/2 1:10/2", "2 A02 0/0 1:5/1,2:3/1", "3 A03 0/0 3:2/1"}, RunOrder("(1,1,'M1','Bolt','C1','S1',15,10,5,0),(2,1,'M1','Bolt','C1','S1',3,10,5,0),(3,1,'M1','Bolt','C1','S2',2,10,5,0)", ""))
+        Assert.Equal({"1 A01 10/2 1:10/2", "2 A04 0/0 4:4/2", "3 A02 0/0 1:5/1,2:3/1", "4 A03 0/0 3:2/1"}, RunOrder("(1,1,'M1','Bolt','C1','S1',15,10,5,0),(2,1,'M1','Bolt','C1','S1',3,10,5,0),(3,1,'M1','Bolt','C1','S2',2,10,5,0),(4,1,'M1','Bolt','C1','S1',4,10,2,0)", ""))
     End Sub
 
     <Fact>
