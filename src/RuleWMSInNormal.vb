@@ -49,11 +49,11 @@ Public Class RuleWMSInNormal
 
     '执行入库规则
     Public Function Execute(ByVal lInMainID As Integer, ByVal strGetQrySQL As String) As Boolean
-        Dim iPalletCount As Integer = 0
-        Dim iMyCount As Integer = 0
+        Dim iPcsToPallet As Integer = 0
+        Dim iPalletInCount As Integer = 0
         Dim iModCount As Integer = 0
-        Dim iRowPcsQty As Integer = 0
-        Dim iPalletID As Integer = 0
+        Dim iFullPalletQty As Integer = 0
+        Dim iPalletQty As Integer = 0
         Dim objSQL As ADODB.Recordset
         Dim objSQL1 As ADODB.Recordset
         Dim objLocation As MTLocation
@@ -90,9 +90,9 @@ Public Class RuleWMSInNormal
             Do Until objSQL.EOF
                 objSQL1 = G_objService.DB_ExecSelectSQL("Select sum(PalletInCount) from WMSPalletDtl where InItemID='" & G_objService.SB_MyVal(objSQL.Fields("InItemID").Value) & "'", False)
                 If objSQL1.EOF = False Then
-                    iMyCount = G_objService.SB_MyVal(objSQL1.Fields(0).Value)
-                    iPalletCount = G_objService.SB_MyVal(G_objService.SB_MyVal(objSQL.Fields("InItemQty").Value) - iMyCount)
-                    If iPalletCount <= 0 Then
+                    iPalletInCount = G_objService.SB_MyVal(objSQL1.Fields(0).Value)
+                    iPcsToPallet = G_objService.SB_MyVal(G_objService.SB_MyVal(objSQL.Fields("InItemQty").Value) - iPalletInCount)
+                    If iPcsToPallet <= 0 Then
                         strErrorMsg = "已生成库位!"
                     End If
                     If objCargo.LoadFromDB(objSQL.Fields("InItemCargoNo").Value) Then
@@ -102,15 +102,15 @@ Public Class RuleWMSInNormal
                         Else
                             iPcsPerPalletInItem = objCargo.PCSPerPallet
                         End If
-                        iPalletID = 0
+                        iPalletQty = 0
                         If iPcsPerPalletInItem > 0 Then
-                            iPalletID = Math.Ceiling(iPalletCount / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                            iPalletQty = Math.Ceiling(iPcsToPallet / G_objService.SB_MyVal(iPcsPerPalletInItem))
                         Else
                             strErrorMsg = "未设置每托件数!"
                         End If
-                        If iPalletID > 1 Then
-                            iRowPcsQty = Int(iPalletCount / G_objService.SB_MyVal(iPcsPerPalletInItem))
-                            For i As Integer = 1 To iRowPcsQty
+                        If iPalletQty > 1 Then
+                            iFullPalletQty = Int(iPcsToPallet / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                            For i As Integer = 1 To iFullPalletQty
                                 objPallet.SetService(G_objService)
                                 objPallet.ClearData(False)
                                 objPallet.InMainID = lInMainID
@@ -133,7 +133,7 @@ Public Class RuleWMSInNormal
                                 End If
                             Next
                             iModCount = 0
-                            iModCount = G_objService.SB_MyVal(iPalletCount - G_objService.SB_MyVal(iPcsPerPalletInItem) * iRowPcsQty)
+                            iModCount = G_objService.SB_MyVal(iPcsToPallet - G_objService.SB_MyVal(iPcsPerPalletInItem) * iFullPalletQty)
                             If iModCount > 0 And iModCount < G_objService.SB_MyVal(iPcsPerPalletInItem) Then
                                 objPalletDtl.SetService(G_objService)
                                 objPalletDtl.ClearData(False)
@@ -143,12 +143,12 @@ Public Class RuleWMSInNormal
                                 objPalletDtl.PackageQty = Math.Ceiling(objPalletDtl.PalletInCount / G_objService.SB_MyVal(objSQL.Fields("InQtyPerPackage").Value))
                                 Call objPalletDtl.SaveToDB(1)
                             End If
-                        ElseIf iPalletID > 0 And iPalletID <= 1 Then
+                        ElseIf iPalletQty > 0 And iPalletQty <= 1 Then
                             objPalletDtl.SetService(G_objService)
                             objPalletDtl.ClearData(False)
                             objPalletDtl.InItemID = G_objService.SB_MyVal(objSQL.Fields("InItemID").Value)
                             objPalletDtl.PalletID = -1
-                            objPalletDtl.PalletInCount = iPalletCount
+                            objPalletDtl.PalletInCount = iPcsToPallet
                             objPalletDtl.PackageQty = Math.Ceiling(objPalletDtl.PalletInCount / G_objService.SB_MyVal(objSQL.Fields("InQtyPerPackage").Value))
                             Call objPalletDtl.SaveToDB(1)
                         End If
