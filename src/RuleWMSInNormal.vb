@@ -91,7 +91,7 @@ Public Class RuleWMSInNormal
                 objSQL1 = G_objService.DB_ExecSelectSQL("Select sum(PalletInCount) from WMSPalletDtl where InItemID='" & G_objService.SB_MyVal(objSQL.Fields("InItemID").Value) & "'", False)
                 If objSQL1.EOF = False Then
                     iPalletInCount = G_objService.SB_MyVal(objSQL1.Fields(0).Value)
-                    iPcsToPallet = G_objService.SB_MyVal(G_objService.SB_MyVal(objSQL.Fields("InItemQty").Value) - iPalletInCount)
+                    iPcsToPallet = G_objService.SB_MyVal(objSQL.Fields("InItemQty").Value) - iPalletInCount
                     If iPcsToPallet <= 0 Then
                         strErrorMsg = "已生成库位!"
                     End If
@@ -104,12 +104,12 @@ Public Class RuleWMSInNormal
                         End If
                         iPalletQty = 0
                         If iPcsPerPalletInItem > 0 Then
-                            iPalletQty = Math.Ceiling(iPcsToPallet / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                            iPalletQty = Math.Ceiling(iPcsToPallet / iPcsPerPalletInItem)
                         Else
                             strErrorMsg = "未设置每托件数!"
                         End If
                         If iPalletQty > 1 Then
-                            iFullPalletQty = Int(iPcsToPallet / G_objService.SB_MyVal(iPcsPerPalletInItem))
+                            iFullPalletQty = Int(iPcsToPallet / iPcsPerPalletInItem)
                             For i As Integer = 1 To iFullPalletQty
                                 objPallet.SetService(G_objService)
                                 objPallet.ClearData(False)
@@ -118,8 +118,8 @@ Public Class RuleWMSInNormal
                                 objPallet.AddType = 0
                                 objPallet.PalletCargoNos = objSQL.Fields("InItemCargoNo").Value
                                 objPallet.PalletCargoNames = objSQL.Fields("InItemCargoName").Value
-                                objPallet.PalletPcsQty = G_objService.SB_MyVal(iPcsPerPalletInItem)
-                                objPallet.PalletPkgQty = Math.Ceiling(G_objService.SB_MyVal(iPcsPerPalletInItem) / G_objService.SB_MyVal(objSQL.Fields("InQtyPerPackage").Value))
+                                objPallet.PalletPcsQty = iPcsPerPalletInItem
+                                objPallet.PalletPkgQty = Math.Ceiling(iPcsPerPalletInItem / G_objService.SB_MyVal(objSQL.Fields("InQtyPerPackage").Value))
                                 objPallet.MakingDate = Now()
                                 objPallet.MakingPersonNo = G_objService.LG_GetParaStr(101)
                                 If objPallet.SaveToDB(-1) Then
@@ -127,14 +127,13 @@ Public Class RuleWMSInNormal
                                     objPalletDtl.ClearData(False)
                                     objPalletDtl.InItemID = G_objService.SB_MyVal(objSQL.Fields("InItemID").Value)
                                     objPalletDtl.PalletID = objPallet.PalletID
-                                    objPalletDtl.PalletInCount = G_objService.SB_MyVal(iPcsPerPalletInItem)
+                                    objPalletDtl.PalletInCount = iPcsPerPalletInItem
                                     objPalletDtl.PackageQty = Math.Ceiling(objPalletDtl.PalletInCount / G_objService.SB_MyVal(objSQL.Fields("InQtyPerPackage").Value))
                                     Call objPalletDtl.SaveToDB(1)
                                 End If
                             Next
-                            iModCount = 0
-                            iModCount = G_objService.SB_MyVal(iPcsToPallet - G_objService.SB_MyVal(iPcsPerPalletInItem) * iFullPalletQty)
-                            If iModCount > 0 And iModCount < G_objService.SB_MyVal(iPcsPerPalletInItem) Then
+                            iModCount = iPcsToPallet - iPcsPerPalletInItem * iFullPalletQty
+                            If iModCount > 0 And iModCount < iPcsPerPalletInItem Then
                                 objPalletDtl.SetService(G_objService)
                                 objPalletDtl.ClearData(False)
                                 objPalletDtl.InItemID = G_objService.SB_MyVal(objSQL.Fields("InItemID").Value)
@@ -173,7 +172,6 @@ Public Class RuleWMSInNormal
                 objPallet.MakingPersonNo = G_objService.LG_GetParaStr(101)
                 objPallet.SaveToDB(-1)
 
-                strSQL = ""
                 strSQL = "Select WMSPalletDtl.*  from WMSPalletDtl,WMSInItem "
                 strSQL = strSQL & " where WMSPalletDtl.InItemID=WMSInItem.InItemID  and WMSPalletDtl.PalletID<0 "
                 strSQL = strSQL & " and WMSInItem.InMainID='" & lInMainID & "' "
