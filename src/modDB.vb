@@ -10,7 +10,7 @@ Module modDB
 
     '取得连接字符串
     Public Function GetConnString(ByVal strPlugInKey As String) As String
-        Dim objNodeList As XmlNode
+        Dim objNode As XmlNode
         Dim objRoot As XmlNode
         Dim objXMLDoc As System.Xml.XmlDocument
         Dim strXMLFile As String
@@ -18,28 +18,28 @@ Module modDB
         objXMLDoc = New System.Xml.XmlDocument
 
         '初始化XML
-        strXMLFile = System.AppDomain.CurrentDomain.BaseDirectory.ToString & conDBConnFile
+        strXMLFile = System.AppDomain.CurrentDomain.BaseDirectory & conDBConnFile
         Call objXMLDoc.Load(strXMLFile)
 
         objRoot = objXMLDoc.SelectSingleNode(conXMLRoot)
 
         If Not objRoot Is Nothing Then
             '------------------------------------------------------------------
-            objNodeList = objRoot.SelectSingleNode("DEBUG_" & strPlugInKey)
-            If Not objNodeList Is Nothing Then
-                If objNodeList.InnerText = "1" Then
+            objNode = objRoot.SelectSingleNode("DEBUG_" & strPlugInKey)
+            If Not objNode Is Nothing Then
+                If objNode.InnerText = "1" Then
                     G_bDebug = True
                 End If
             End If
             '------------------------------------------------------------------
-            objNodeList = objRoot.SelectSingleNode(strPlugInKey)
-            If Not objNodeList Is Nothing Then
-                Return objNodeList.InnerText
+            objNode = objRoot.SelectSingleNode(strPlugInKey)
+            If Not objNode Is Nothing Then
+                Return objNode.InnerText
             End If
 
-            objNodeList = objRoot.SelectSingleNode(conXMLConn)
-            If Not objNodeList Is Nothing Then
-                Return objNodeList.InnerText
+            objNode = objRoot.SelectSingleNode(conXMLConn)
+            If Not objNode Is Nothing Then
+                Return objNode.InnerText
             End If
         End If
 
